@@ -229,7 +229,7 @@ Public Class ExportLabel
 
     Private ReadOnly Property BrightBlue() As Color
         Get
-            Return System.Drawing.Color.FromArgb(255, 153, 153, 153)
+            Return System.Drawing.Color.FromArgb(255, 0, 102, 204)
         End Get
     End Property
 End Class

@@ -5,7 +5,7 @@ Public Class ExportLabelTests
     Public Sub EnabledPaintsItsColoursAndCursor()
         Using label As New ExportLabel()
             label.Enabled = True
-            Assert.Equal(Color.FromArgb(153, 153, 153).ToArgb(), label.BackColor.ToArgb())
+            Assert.Equal(Color.FromArgb(0, 102, 204).ToArgb(), label.BackColor.ToArgb())
             Assert.Equal(Color.White.ToArgb(), label.ForeColor.ToArgb())
             Assert.Same(Cursors.Hand, label.Cursor)
 
