@@ -1,7 +1,6 @@
 Imports System.Reflection
 Imports System.Security.Cryptography
 Imports System.IO
-Imports System.Runtime.InteropServices
 
 <System.Reflection.Obfuscation(Feature:="dead code", Exclude:=True, StripAfterObfuscation:=False)> _
 Friend Class ProtectedStreamReader
@@ -19,9 +18,8 @@ Friend Class ProtectedStreamReader
     Public Shared Function ReadProtectedStream(ByVal source As Stream) As MemoryStream
 
         Dim reader As New BinaryReader(source)
-        Dim des As New System.Security.Cryptography.DESCryptoServiceProvider
-        Dim headerSize As UInt16 = reader.ReadUInt16
-        Dim headerLength As Integer = headerSize
+        Dim des As New DESCryptoServiceProvider
+        Dim headerLength As Integer = reader.ReadUInt16
         Dim header As Byte() = New Byte(headerLength - 1) {}
         reader.Read(header, 0, headerLength)
 
@@ -116,7 +114,7 @@ Friend Class ProtectedStreamReader
         If rsa IsNot Nothing Then
 
             output.Position = 0
-            If Not ProtectedStreamReader.VerifySignature(rsa, output, signature) Then Throw New InvalidOperationException
+            If Not VerifySignature(rsa, output, signature) Then Throw New InvalidOperationException
 
         End If
 
@@ -149,10 +147,10 @@ Friend Class ProtectedStreamReader
     Private Shared Function ParseKeyBlob(ByVal blob() As Byte) As RSAParameters
         Dim isPublic As Boolean = (blob.Length = 160)
         If isPublic Then
-            If Not ProtectedStreamReader.MatchesAt(blob, ProtectedStreamReader.publicKeyMagic, 20) Then Return Nothing
+            If Not MatchesAt(blob, publicKeyMagic, 20) Then Return Nothing
         End If
         If Not isPublic Then
-            If Not ProtectedStreamReader.MatchesAt(blob, ProtectedStreamReader.privateKeyMagic, 8) Then Return Nothing
+            If Not MatchesAt(blob, privateKeyMagic, 8) Then Return Nothing
         End If
 
         Dim parameters As New RSAParameters
@@ -161,12 +159,12 @@ Friend Class ProtectedStreamReader
 
         offset += 8
         size = 4
-        parameters.Exponent = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.Exponent = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.Exponent)
 
         offset += size
         size = 128
-        parameters.Modulus = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.Modulus = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.Modulus)
         If isPublic Then
             Return parameters
@@ -174,27 +172,27 @@ Friend Class ProtectedStreamReader
 
         offset += size
         size = 64
-        parameters.P = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.P = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.P)
         offset += size
         size = 64
-        parameters.Q = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.Q = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.Q)
         offset += size
         size = 64
-        parameters.DP = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.DP = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.DP)
         offset += size
         size = 64
-        parameters.DQ = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.DQ = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.DQ)
         offset += size
         size = 64
-        parameters.InverseQ = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.InverseQ = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.InverseQ)
         offset += size
         size = 128
-        parameters.D = ProtectedStreamReader.CopyBytes(blob, offset, size)
+        parameters.D = CopyBytes(blob, offset, size)
         Array.Reverse(parameters.D)
 
         Return parameters
