@@ -84,7 +84,7 @@ Friend Class ProtectedStreamReader
 
                 If isEncoded Then
 
-                    t.dl(decryptor, output)
+                    StreamDecoder.Decode(decryptor, output)
 
                 Else
 
@@ -101,7 +101,7 @@ Friend Class ProtectedStreamReader
 
             If isEncoded Then
 
-                t.dl(reader.BaseStream, output)
+                StreamDecoder.Decode(reader.BaseStream, output)
 
             Else
 

@@ -1,9 +1,9 @@
 ' Stand-in for the protection tool's decoder, which this project does not hold. ProtectedStreamReader
 ' calls it for streams whose header marks them encoded; this project writes no working decoder for
 ' what its code hides, so such streams are refused.
-Friend Module t
+Friend Module StreamDecoder
 
-    Sub dl(ByVal source As System.IO.Stream, ByVal destination As System.IO.Stream)
+    Sub Decode(ByVal source As System.IO.Stream, ByVal destination As System.IO.Stream)
         Throw New NotSupportedException("Encoded protected streams need the protection tool's decoder, which is not part of msplugin.")
     End Sub
 
